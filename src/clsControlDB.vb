@@ -30,6 +30,7 @@ Public Class clsControlDB
 
     Public MeasMain As clsMeasMain
     Public MeasSub As clsMeasSub
+    Public MeasCondition As clsMeasCondition
 
     Public SetLang As clsSetLang
     Public DBVersion As clsDBVersion
@@ -41,6 +42,7 @@ Public Class clsControlDB
     ''' </summary>
     Sub New(ByVal sPath As String)
         sLogPath = sPath
+        System.Text.Encoding.RegisterProvider(System.Text.CodePagesEncodingProvider.Instance)
         Folder = New clsFolder
         UserMode = New clsUserMode
         LoginUser = New clsLoginUser
@@ -51,6 +53,7 @@ Public Class clsControlDB
         MeasModeSub = New clsMeasModeSub
         MeasMain = New clsMeasMain
         MeasSub = New clsMeasSub
+        MeasCondition = New clsMeasCondition
         SetLang = New clsSetLang
         DBVersion = New clsDBVersion
     End Sub
@@ -71,6 +74,7 @@ Public Class clsControlDB
         MeasModeSub = Nothing
         MeasMain = Nothing
         MeasSub = Nothing
+        MeasCondition = Nothing
         SetLang = Nothing
         DBVersion = Nothing
         sqlCn = Nothing
@@ -125,6 +129,7 @@ Public Class clsControlDB
             MeasModeSub.sqlCn = sqlCn                   'Set by Dispose 
             MeasMain.sqlCn = sqlCn                      'Set by Dispose 
             MeasSub.sqlCn = sqlCn                       'Set by Dispose 
+            MeasCondition.sqlCn = sqlCn                 'Set by Dispose
             SetLang.sqlCn = sqlCn                       'Set by Dispose
             DBVersion.sqlCn = sqlCn                     'Set by Dispose
         Catch Ex As Exception

@@ -430,6 +430,7 @@ Public Class clsMeasMain
             End If
 
             cCmd = DeleteSQL & IIf(cCndt = "", "", " WHERE " & cCndt)
+            If cCmd.EndsWith(",") Then Mid(cCmd, cCmd.Length, 1) = " "
             sqlComm = New OleDbCommand(cCmd, sqlConn)
             sqlComm.ExecuteNonQuery()
         Catch ex As Exception
@@ -563,6 +564,7 @@ Public Class clsMeasMain
                 End If
             End If
             cCmd = cCmd & IIf(cCndt = "", "", " WHERE " & cCndt)
+            If cCmd.EndsWith(",") Then Mid(cCmd, cCmd.Length, 1) = " "
 
             da = New OleDbDataAdapter(SelectSQL & cCmd, sqlConn)    ' û∞ÿïÍ◊(MeasMain)ÇóòópÇµÇƒOleDBDataAdapter(ADO .NET)ÇçÏê¨
             da.Fill(wDs, TBL_NAME)                                  ' DataAdapterÇ÷MeasMainÇÉçÅ[Éh

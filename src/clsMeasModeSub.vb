@@ -311,16 +311,18 @@ Public Class clsMeasModeSub
 
         sSQL = UpdateSQL & _
                 "TimeInterval = " & ChgObjToSqlStr(nTimeInterval) & _
-                "UpdateTime = " & Now()
+                "UpdateDateTime = ?"
 
         If Mid(sSQL, sSQL.Length, 1) = "," Then     ' 最後の１文字（カンマ）をスペースに置換
             Mid(sSQL, sSQL.Length, 1) = " "
         End If
 
-        sSQL = sSQL & " WHERE ID = " & lnID.ToString & " AND TimeStart = " & dtTimeStart
+        sSQL = sSQL & " WHERE ID = " & lnID.ToString & " AND TimeStart = ?"
 
         Try
             sqlCmd = New OleDbCommand(sSQL, sqlConn)
+            sqlCmd.Parameters.AddWithValue("UpdateDateTime", Now())
+            sqlCmd.Parameters.AddWithValue("TimeStart", dtTimeStart)
             sqlCmd.ExecuteNonQuery()
 
         Catch ex As Exception

@@ -12,7 +12,7 @@ Public Class clsMeasSub
     '----- Start of Meassub table related definition ------
     Private Const SelectSQL As String = "SELECT * FROM MeasSub"
     Private Const DeleteSQL As String = "DELETE FROM MeasSub"
-    Private Const InsertSQL As String = "INSERT INTO MeasSub (MeasureID,MeasDateTime,Exclude,Sleep,Manual,DataID,Comment,KorO,KPp,KDia,KPul,KSys,Kmap,KDP,KError,Kecode,KRetry,KEvent,KArchFact,KConnected2021,KKey,Opp,ODia,OPul,Osys,Omap,ODP,OError,Oecode,Oretry,Oevent,OArchFact,OConnected2021,OKey,KODataID) VALUES ("
+    Private Const InsertSQL As String = "INSERT INTO MeasSub (MeasureID,MeasDateTime,Exclude,Sleep,Manual,DataID,Comment,KorO,KPp,KDia,KPul,KSys,Kmap,KDP,KError,Kecode,Opp,ODia,OPul,Osys,Omap,ODP,OError,Oecode,KODataID) VALUES ("
     Private Const UpdateSQL As String = "UPDATE MeasSub SET "
     Private Const TBL_NAME As String = "MeasSub"
 

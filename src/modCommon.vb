@@ -21,7 +21,7 @@ Module modCommon
     ''' </summary>
     ''' <param name="sWriteMsg"></param>
     Friend Sub WriteLogFile(ByVal sWriteMsg As String)
-        Dim fs As FileStream = File.OpenWrite(sLogPath & "\ControlDB_" & Format(Now, "yyyyMMdd") & ".log")
+        Dim fs As FileStream = File.OpenWrite(Path.Combine(sLogPath, "ControlDB_" & Format(Now, "yyyyMMdd") & ".log"))
         Dim sw As StreamWriter = New StreamWriter(fs, Encoding.GetEncoding(932))
 
         sw.BaseStream.Seek(0, SeekOrigin.End)
