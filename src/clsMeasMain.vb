@@ -700,7 +700,7 @@ Public Class clsMeasMain
                 With tData(ii)
                     wRow = dt.NewRow
                     wRow.Item("PatientID") = .PatientID
-                    wRow.Item("MeasDateTime") = tim
+                    wRow.Item("MeasDateTime") = .MeasDateTime
                     wRow.Item("MeasMach") = .MeasMach
                     wRow.Item("ModeCSV") = .ModeCSV
                     wRow.Item("AnalyzeMode") = .AnalyzeMode
