@@ -11,7 +11,6 @@ Namespace System.Data.OleDb
     Public Class OleDbCommand
         Inherits DbCommand
 
-        Friend Const DateFormat As String = "yyyy-MM-dd HH:mm:ss"
         ' A quoted string is kept as it is; a ? or a date literal outside one is rewritten.
         Private Shared ReadOnly Marks As New Regex("'[^']*'|\?|#[^#']*#")
 
@@ -45,8 +44,8 @@ Namespace System.Data.OleDb
             End Get
         End Property
 
-        Friend Shared Function ToText(value As Date) As String
-            Return value.ToString(DateFormat, CultureInfo.InvariantCulture)
+        Private Shared Function ToText(value As Date) As String
+            Return value.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture)
         End Function
 
         ''' <summary>
