@@ -62,8 +62,7 @@ Public Class clsControlDB
     'Disposeされたとき、ファイナライズされた時のいずれかの瞬間にされる
 
     Protected Overridable Overloads Sub Dispose(ByVal disposing As Boolean)
-        ' Only references are cleared here; the connection is not closed by this method, so
-        ' CloseDB comes first.
+        ' The connection is closed here too, so a caller that skips CloseDB leaves no file open.
         Folder = Nothing
         UserMode = Nothing
         LoginUser = Nothing
@@ -77,6 +76,7 @@ Public Class clsControlDB
         MeasCondition = Nothing
         SetLang = Nothing
         DBVersion = Nothing
+        CloseDB()
         sqlCn = Nothing
     End Sub
 

@@ -232,17 +232,19 @@ Public Class clsFolder
             If Not IsNumeric(sMeasMode) Then Return False
         End If
         Try
-            Dim odaFolder As OleDbDataAdapter = New OleDbDataAdapter("SELECT * FROM Folder WHERE ParentID = " & sParentID.Trim, sqlConn)
+            Dim odaFolder As OleDbDataAdapter = New OleDbDataAdapter("SELECT * FROM Folder WHERE ID = ?", sqlConn)
+            odaFolder.SelectCommand.Parameters.AddWithValue("@ID", CLng(sID.Trim))
             odaFolder.Fill(dsFolder, TBL_NAME)
             ' The builder must exist before Update so the adapter can generate the UPDATE command
             ' from the SELECT.
             Dim ocbFolder As OleDbCommandBuilder = New OleDbCommandBuilder(odaFolder)
-            ' Every folder under sParentID gets the same Name and MeasMode.
+            ' As in UpdateRecord, folder sID moves under sParentID, and an empty sName or sMeasMode
+            ' leaves that column as it is.
             For Each drFolder In dsFolder.Tables(TBL_NAME).Rows
                 drFolder.BeginEdit()
-                drFolder("Name") = sName.Trim
-                ' Val of an empty string is 0, so leaving out sMeasMode writes 0 here.
-                drFolder("MeasMode") = Val(sMeasMode.Trim)
+                drFolder("ParentID") = CLng(sParentID.Trim)
+                If sName <> vbNullString Then drFolder("Name") = sName.Trim
+                If sMeasMode <> vbNullString Then drFolder("MeasMode") = Val(sMeasMode.Trim)
                 drFolder.EndEdit()
             Next
             odaFolder.Update(dsFolder, TBL_NAME)

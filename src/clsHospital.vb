@@ -199,12 +199,12 @@ Public Class clsHospital
         End If
         Try
             sqlCmd = New OleDbCommand(sqlTxt, sqlConn)
-            sqlCmd.Parameters.AddWithValue("@LastName", tData.LastName.Trim)
-            sqlCmd.Parameters.AddWithValue("@FirstName", tData.FirstName.Trim)
-            sqlCmd.Parameters.AddWithValue("@Address", tData.Address.Trim)
-            sqlCmd.Parameters.AddWithValue("@Phone", tData.Phone.Trim)
-            sqlCmd.Parameters.AddWithValue("@Email", tData.Email.Trim)
-            sqlCmd.Parameters.AddWithValue("@CompanyName", tData.CompanyName.Trim)
+            sqlCmd.Parameters.AddWithValue("@LastName", Trim(tData.LastName))
+            sqlCmd.Parameters.AddWithValue("@FirstName", Trim(tData.FirstName))
+            sqlCmd.Parameters.AddWithValue("@Address", Trim(tData.Address))
+            sqlCmd.Parameters.AddWithValue("@Phone", Trim(tData.Phone))
+            sqlCmd.Parameters.AddWithValue("@Email", Trim(tData.Email))
+            sqlCmd.Parameters.AddWithValue("@CompanyName", Trim(tData.CompanyName))
             sqlCmd.ExecuteNonQuery()
         Catch ex As Exception
             sErr = ex.Message
@@ -230,12 +230,12 @@ Public Class clsHospital
             cmdBld = New OleDbCommandBuilder(sqlDa)
             For Each dRow In dtSet.Tables(TBL_NAME).Rows
                 dRow.BeginEdit()
-                dRow.Item("LastName") = tData.LastName.Trim
-                dRow.Item("FirstName") = tData.FirstName.Trim
-                dRow.Item("Address") = tData.Address.Trim
-                dRow.Item("Phone") = tData.Phone.Trim
-                dRow.Item("Email") = tData.Email.Trim
-                dRow.Item("CompanyName") = tData.CompanyName.Trim
+                dRow.Item("LastName") = Trim(tData.LastName)
+                dRow.Item("FirstName") = Trim(tData.FirstName)
+                dRow.Item("Address") = Trim(tData.Address)
+                dRow.Item("Phone") = Trim(tData.Phone)
+                dRow.Item("Email") = Trim(tData.Email)
+                dRow.Item("CompanyName") = Trim(tData.CompanyName)
                 dRow.EndEdit()
             Next
             sqlDa.Update(dtSet, TBL_NAME)

@@ -64,12 +64,12 @@ Public Class clsLoginUser
     End Property
     Public ReadOnly Property LastLoginDateTime As Date
         Get
-            Return "" & sqlDr.Item("LastLoginDateTime")
+            Return IIf(IsDBNull(sqlDr.Item("LastLoginDateTime")), Nothing, sqlDr.Item("LastLoginDateTime"))
         End Get
     End Property
     Public ReadOnly Property LastLogoutDateTime As Date
         Get
-            Return "" & sqlDr.Item("LastLogoutDateTime")
+            Return IIf(IsDBNull(sqlDr.Item("LastLogoutDateTime")), Nothing, sqlDr.Item("LastLogoutDateTime"))
         End Get
     End Property
     Public ReadOnly Property Reserve As String

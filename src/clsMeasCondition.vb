@@ -331,19 +331,19 @@ Public Class clsMeasCondition
             Mid(sSql, sSql.Length, 1) = " "
         End If
 
-        If sID <> vbNullString AndAlso sID.Trim <> vbNullString Then
-            sWhere = sWhere & "ID = " & CLng(sID.Trim)
-        End If
-        If sPatientID <> vbNullString AndAlso sPatientID.Trim <> vbNullString Then
-            sWhere = sWhere & IIf(sWhere = "", "", " AND ") & "PatientID = " & CLng(sPatientID.Trim)
-        End If
-        If sRecorderType <> vbNullString AndAlso sRecorderType.Trim <> vbNullString Then
-            sWhere = sWhere & IIf(sWhere = "", "", " AND ") & "RecorderType = '" & Replace(sRecorderType.Trim, "'", "''") & "'"
-        End If
-
-        sSql = sSql & IIf(sWhere = "", "", " WHERE " & sWhere)
-
         Try
+            If sID <> vbNullString AndAlso sID.Trim <> vbNullString Then
+                sWhere = sWhere & "ID = " & CLng(sID.Trim)
+            End If
+            If sPatientID <> vbNullString AndAlso sPatientID.Trim <> vbNullString Then
+                sWhere = sWhere & IIf(sWhere = "", "", " AND ") & "PatientID = " & CLng(sPatientID.Trim)
+            End If
+            If sRecorderType <> vbNullString AndAlso sRecorderType.Trim <> vbNullString Then
+                sWhere = sWhere & IIf(sWhere = "", "", " AND ") & "RecorderType = '" & Replace(sRecorderType.Trim, "'", "''") & "'"
+            End If
+
+            sSql = sSql & IIf(sWhere = "", "", " WHERE " & sWhere)
+
             UpdCmd = New OleDbCommand(sSql, sqlConn)
             UpdCmd.ExecuteNonQuery()
         Catch ex As Exception

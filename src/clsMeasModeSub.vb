@@ -264,7 +264,7 @@ Public Class clsMeasModeSub
         Dim sWhere As String = ""
 
         Try
-            If Not IsNumeric(sID) Then      ' 数値チェック
+            If sID <> Nothing AndAlso Not IsNumeric(sID) Then      ' 数値チェック
                 sErr = "第１引数ミス"
                 Return False
             End If

@@ -520,13 +520,13 @@ Public Class clsMeasSub
             End If
         End If
 
-        If Mid(strWhere, strWhere.Length, 1) = "," Then
-            Mid(strWhere, strWhere.Length, 1) = " "
-        End If
-
-        sSql = sSql & IIf(strWhere = "", "", " WHERE " & strWhere)
-
         Try
+            If Mid(strWhere, strWhere.Length, 1) = "," Then
+                Mid(strWhere, strWhere.Length, 1) = " "
+            End If
+
+            sSql = sSql & IIf(strWhere = "", "", " WHERE " & strWhere)
+
             cmd = New OleDbCommand(sSql, sqlConn)
             ' OLE DB placeholders are positional. The 26 SET values go first, then ID, then
             ' MeasureID, in the same order the ? marks appear in the statement.

@@ -56,7 +56,9 @@ Module modCommon
                 Case "Date", "DateTime"
                     sWorkData = "#" & CDate(objTmp).Month.ToString("00") & "/" & CDate(objTmp).Day.ToString("00") & "/" & CDate(objTmp).Year.ToString("0000") & " " & _
                                 Format(CDate(objTmp), "HH:mm:ss") & "#,"
-                Case "Integer", "Long", "Single", "Double", "Byte"
+                Case "DBNull"
+                    sWorkData = "NULL,"
+                Case "Integer", "Long", "Single", "Double", "Byte", "Short", "Decimal"
                     sWorkData = Val(objTmp).ToString & ","
             End Select
         End If

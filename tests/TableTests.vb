@@ -82,10 +82,11 @@ Public Class TableTests
         Assert.Equal({1L, 3L, 2L}, rows.Select(Function(r) r.MeasMode))
         Assert.Equal({0L, 0L, 1L}, rows.Select(Function(r) r.ParentID))
 
-        Assert.True(db.Folder.UpdateRecord2("0", "0", "Ward", "4"))
+        Assert.True(db.Folder.UpdateRecord2("3", "0", "", "4"))
         Assert.True(db.Folder.GetData("ORDER BY ID", rows))
-        Assert.Equal({"Ward", "Ward", "Ward B"}, rows.Select(Function(r) r.Name))
-        Assert.Equal({4L, 4L, 2L}, rows.Select(Function(r) r.MeasMode))
+        Assert.Equal({"Root", "Ward C", "Ward B"}, rows.Select(Function(r) r.Name))
+        Assert.Equal({1L, 3L, 4L}, rows.Select(Function(r) r.MeasMode))
+        Assert.Equal({0L, 0L, 0L}, rows.Select(Function(r) r.ParentID))
 
         Assert.True(db.Folder.DeleteRecord("1"))
         rows = Nothing
@@ -131,6 +132,7 @@ Public Class TableTests
         Assert.True(db.LoginUser.CreateRecordSet("ORDER BY ID"))
         Assert.True(db.LoginUser.Read())
         Assert.Equal("admin", db.LoginUser.UserName)
+        Assert.Equal(Date.MinValue, db.LoginUser.LastLoginDateTime)
         Assert.True(db.LoginUser.Read())
         Assert.Equal("n2", db.LoginUser.UserPassword)
         Assert.Equal(20, db.LoginUser.Authority)
