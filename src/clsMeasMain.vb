@@ -4,7 +4,7 @@ Imports System
 Imports System.Data.OleDb
 
 Public Class clsMeasMain
-    Public Structure tMeasMain                                                  ' tData Y:ééìÆíË
+    Public Structure tMeasMain
         Public ID As Long
         Public PatientID As Long
         Public MeasDateTime As Date
@@ -51,51 +51,39 @@ Public Class clsMeasMain
     Const UpdateSQL = "UPDATE MeasMain SET "
 
     Const TBL_NAME = "MeasMain"
-    Private sqlConn As OleDbConnection             ' ê⁄ë±ägí£ÉIÉuÉWÉFÉNÉ
+    Private sqlConn As OleDbConnection
     Private sqlDr As OleDbDataReader
     Public Sub New()
         sqlConn = New OleDbConnection
     End Sub
     Public ReadOnly Property ID() As Long
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("ID")
-            Return nn
+            Return Nothing & sqlDr.Item("ID")
         End Get
     End Property
     Public ReadOnly Property PatientID() As Long
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("PatientID")
-            Return nn
+            Return Nothing & sqlDr.Item("PatientID")
         End Get
     End Property
     Public ReadOnly Property MeasDateTime() As Date
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("MeasDateTime")
-            Return nn
+            Return Nothing & sqlDr.Item("MeasDateTime")
         End Get
     End Property
     Public ReadOnly Property MeasMach() As String
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("MeasMach")
-            Return nn
+            Return Nothing & sqlDr.Item("MeasMach")
         End Get
     End Property
     Public ReadOnly Property ModeCSV() As String
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("ModeCSV")
-            Return nn
+            Return Nothing & sqlDr.Item("ModeCSV")
         End Get
     End Property
     Public ReadOnly Property AnalyzeMode() As Integer
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("AnalyzeMode")
-            Return nn
+            Return Nothing & sqlDr.Item("AnalyzeMode")
         End Get
     End Property
     Public ReadOnly Property StartAll() As Date
@@ -105,9 +93,7 @@ Public Class clsMeasMain
     End Property
     Public ReadOnly Property PeriodAll() As Long
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("PeriodAll")
-            Return nn
+            Return Nothing & sqlDr.Item("PeriodAll")
         End Get
     End Property
     Public ReadOnly Property StartPart() As Date
@@ -117,198 +103,142 @@ Public Class clsMeasMain
     End Property
     Public ReadOnly Property PeriodPart() As Long
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("PeriodPart")
-            Return nn
+            Return Nothing & sqlDr.Item("PeriodPart")
         End Get
     End Property
     Public ReadOnly Property H1Amin() As Integer
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("H1Amin")
-            Return nn
+            Return Nothing & sqlDr.Item("H1Amin")
         End Get
     End Property
     Public ReadOnly Property H1Amax() As Integer
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("H1Amax")
-            Return nn
+            Return Nothing & sqlDr.Item("H1Amax")
         End Get
     End Property
     Public ReadOnly Property H2Amin() As Integer
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("H2Amin")
-            Return nn
+            Return Nothing & sqlDr.Item("H2Amin")
         End Get
     End Property
     Public ReadOnly Property H2Amax() As Integer
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("H2Amax")
-            Return nn
+            Return Nothing & sqlDr.Item("H2Amax")
         End Get
     End Property
     Public ReadOnly Property H1Pmin() As Integer
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("H1Pmin")
-            Return nn
+            Return Nothing & sqlDr.Item("H1Pmin")
         End Get
     End Property
     Public ReadOnly Property H1Pmax() As Integer
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("H1Pmax")
-            Return nn
+            Return Nothing & sqlDr.Item("H1Pmax")
         End Get
     End Property
     Public ReadOnly Property H2Pmin() As Integer
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("H2Pmin")
-            Return nn
+            Return Nothing & sqlDr.Item("H2Pmin")
         End Get
     End Property
     Public ReadOnly Property H2Pmax() As Integer
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("H2Pmax")
-            Return nn
+            Return Nothing & sqlDr.Item("H2Pmax")
         End Get
     End Property
     Public ReadOnly Property Val1A() As Integer
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("Val1A")
-            Return nn
+            Return Nothing & sqlDr.Item("Val1A")
         End Get
     End Property
     Public ReadOnly Property Val2A() As Integer
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("Val2A")
-            Return nn
+            Return Nothing & sqlDr.Item("Val2A")
         End Get
     End Property
     Public ReadOnly Property Val1P() As Integer
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("Val1P")
-            Return nn
+            Return Nothing & sqlDr.Item("Val1P")
         End Get
     End Property
     Public ReadOnly Property Val2P() As Integer
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("Val2P")
-            Return nn
+            Return Nothing & sqlDr.Item("Val2P")
         End Get
     End Property
     Public ReadOnly Property DataSelected() As Boolean
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("DataSelected")
-            Return nn
+            Return Nothing & sqlDr.Item("DataSelected")
         End Get
     End Property
     Public ReadOnly Property RiseTime() As String
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("RiseTime")
-            Return nn
+            Return Nothing & sqlDr.Item("RiseTime")
         End Get
     End Property
     Public ReadOnly Property BedTime() As String
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("BedTime")
-            Return nn
+            Return Nothing & sqlDr.Item("BedTime")
         End Get
     End Property
     Public ReadOnly Property FirstPrs() As String
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("FirstPrs")
-            Return nn
+            Return Nothing & sqlDr.Item("FirstPrs")
         End Get
     End Property
     Public ReadOnly Property CuffSize() As String
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("CuffSize")
-            Return nn
+            Return Nothing & sqlDr.Item("CuffSize")
         End Get
     End Property
     Public ReadOnly Property RecorderID() As String
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("RecorderID")
-            Return nn
+            Return Nothing & sqlDr.Item("RecorderID")
         End Get
     End Property
     Public ReadOnly Property BuzzerMode() As Boolean
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("BuzzerMode")
-            Return nn
+            Return Nothing & sqlDr.Item("BuzzerMode")
         End Get
     End Property
     Public ReadOnly Property DispMode() As Boolean
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("DispMode")
-            Return nn
+            Return Nothing & sqlDr.Item("DispMode")
         End Get
     End Property
     Public ReadOnly Property MeasMode() As Integer
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("MeasMode")
-            Return nn
+            Return Nothing & sqlDr.Item("MeasMode")
         End Get
     End Property
     Public ReadOnly Property LastSelected() As Boolean
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("LastSelected")
-            Return nn
+            Return Nothing & sqlDr.Item("LastSelected")
         End Get
     End Property
     Public ReadOnly Property CreateUserName() As String
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("CreateUserName")
-            Return nn
+            Return Nothing & sqlDr.Item("CreateUserName")
         End Get
     End Property
     Public ReadOnly Property UpdateUserName() As String
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("UpdateUserName")
-            Return nn
+            Return Nothing & sqlDr.Item("UpdateUserName")
         End Get
     End Property
     Public ReadOnly Property CreateDateTime() As Date
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("CreateDateTime")
-            Return nn
+            Return Nothing & sqlDr.Item("CreateDateTime")
         End Get
     End Property
     Public ReadOnly Property UpdateDateTime() As Date
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("UpdateDateTime")
-            Return nn
+            Return Nothing & sqlDr.Item("UpdateDateTime")
         End Get
     End Property
     Public ReadOnly Property Comment() As String
         Get
-            Dim nn = Nothing
-            nn = nn & sqlDr.Item("Comment")
-            Return nn
+            Return Nothing & sqlDr.Item("Comment")
         End Get
     End Property
     Friend WriteOnly Property sqlCn() As OleDbConnection
@@ -330,23 +260,23 @@ Public Class clsMeasMain
             End If
         End Get
     End Property
-    Public Function CreateRecordSet(Optional ByVal sCondition As String = "", Optional ByRef sErr As String = "") As Boolean    ' ÉåÉRÅ[ÉhÉZÉbÉgÇçÏê¨
+    Public Function CreateRecordSet(Optional ByVal sCondition As String = "", Optional ByRef sErr As String = "") As Boolean
         Dim sqlComm As OleDbCommand = Nothing
         Try
             sqlComm = New OleDbCommand("SELECT * FROM MeasMain " & sCondition, sqlConn)
-            sqlDr = sqlComm.ExecuteReader                             ' sqlDR Á™Åè
-        Catch ex As Exception                                       ' ÉGÉâÅ[î≠ê∂èàóù
-            sErr = ex.Message                                       ' ÉGÉâÅ[ÉÅÉbÉZÅ[ÉWÅiÉVÉXÉeÉÄÅjäiî[
+            sqlDr = sqlComm.ExecuteReader
+        Catch ex As Exception
+            sErr = ex.Message
             WriteLogFile("Err:MeasMain:CreateRecordSet:" & ex.Message)
-            Return False                                            '   False Çï‘Ç∑
+            Return False
         Finally
-            If IsNothing(sqlComm) = False Then                  ' sqlComm Çä÷òA
-                sqlComm.Dispose()                                   '   sqlComm ÇÃóÃàÊâï˙
+            If IsNothing(sqlComm) = False Then
+                sqlComm.Dispose()
             End If
         End Try
-        Return True                                                 ' True Çï‘Ç∑
+        Return True
     End Function
-    Public Function CloseReader(Optional ByRef sErr As String = "") As Boolean                                     ' SqlDataReader âï˙
+    Public Function CloseReader(Optional ByRef sErr As String = "") As Boolean
         Try
             sqlDr.Close()
         Catch ex As Exception
@@ -356,7 +286,7 @@ Public Class clsMeasMain
         End Try
         Return True
     End Function
-    Public Function Read(Optional ByRef sErr As String = "") As Boolean                                            ' ÉåÉRÅ[ÉhÇì«Ç›çûÇﬁ
+    Public Function Read(Optional ByRef sErr As String = "") As Boolean
         Try
             Read = sqlDr.Read()
         Catch ex As Exception
@@ -366,11 +296,11 @@ Public Class clsMeasMain
         End Try
     End Function
     Public Function InsertRecord(ByVal tData As tMeasMain, _
-                                 Optional ByRef sErr As String = "") As Boolean                                    ' ÉåÉRÅ[ÉhÇë}Ç¶ÇÈ
+                                 Optional ByRef sErr As String = "") As Boolean
         Dim sqlComm As OleDbCommand = Nothing
         Dim cCmd As String = ""
         Try
-            tData.LastSelected = True                                           ' LastSelectedÅ®TRUEÅiçXêVÇ™ímÇÃÇ›Çæ‚è„ÇÅI
+            tData.LastSelected = True
             cCmd = InsertSQL & "?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?"
             cCmd = cCmd & ");"
             sqlComm = New OleDbCommand(cCmd, sqlConn)
@@ -407,7 +337,7 @@ Public Class clsMeasMain
     Public Function DeleteRecord(Optional ByVal sID As String = "", _
                                  Optional ByVal sPatientID As String = "", _
                                  Optional ByVal sMeasDateTime As String = "", _
-                                 Optional ByRef sErr As String = "") As Boolean                                    ' ÉåÉRÅ[Éhç⁄èúÇãÅÇﬂÇÈ
+                                 Optional ByRef sErr As String = "") As Boolean
         Dim sqlComm As OleDbCommand = Nothing
         Dim cCmd As String = ""
         Dim cCndt As String = ""
@@ -448,7 +378,7 @@ Public Class clsMeasMain
                                  Optional ByVal sID As String = "", _
                                  Optional ByVal sPatientID As String = "", _
                                  Optional ByVal sMeasDateTime As String = "", _
-                                 Optional ByRef sErr As String = "") As Boolean                                    ' ÉåÉRÅ[ÉhçXêVÇ∑ÇÈ
+                                 Optional ByRef sErr As String = "") As Boolean
         Dim sqlComm As OleDbCommand = Nothing
         Dim cCmd As String = ""
         Dim cCndt As String = ""
@@ -539,7 +469,7 @@ Public Class clsMeasMain
                                  Optional ByVal sID As String = "", _
                                  Optional ByVal sPatientID As String = "", _
                                  Optional ByVal sMeasDateTime As String = "", _
-                                 Optional ByRef sErr As String = "") As Boolean                                  ' ÉåÉRÅ[ÉhçXêVÇ∑ÇÈÅ@<2>
+                                 Optional ByRef sErr As String = "") As Boolean
         Dim wRow As DataRow
         Dim da As OleDbDataAdapter
         Dim cb As OleDbCommandBuilder
@@ -566,11 +496,11 @@ Public Class clsMeasMain
             cCmd = cCmd & IIf(cCndt = "", "", " WHERE " & cCndt)
             If cCmd.EndsWith(",") Then Mid(cCmd, cCmd.Length, 1) = " "
 
-            da = New OleDbDataAdapter(SelectSQL & cCmd, sqlConn)    ' û∞ÿïÍ◊(MeasMain)ÇóòópÇµÇƒOleDBDataAdapter(ADO .NET)ÇçÏê¨
-            da.Fill(wDs, TBL_NAME)                                  ' DataAdapterÇ÷MeasMainÇÉçÅ[Éh
-            cb = New OleDbCommandBuilder(da)                        ' OleDBDataAdapterÇóòópÇµÇƒOleDBCommandBuilder(ADO .NET)ÇçÏê¨ÅiNEEDEDÅj
-            For Each wRow In wDs.Tables(TBL_NAME).Rows              ' MeasMainìêèd Å´ÅiñºëOïïÇ…ílÇÃï‚ä«Ç»ÇµÇ÷Åj
-                wRow.BeginEdit()                                    '   ÉåÉRÅ[Éhç¿ïWìoò^Ç…ãxÇçló∂ÅiÇ»ÇÒÇ≈Ç∑Ç©ÅH)
+            da = New OleDbDataAdapter(SelectSQL & cCmd, sqlConn)
+            da.Fill(wDs, TBL_NAME)
+            cb = New OleDbCommandBuilder(da)
+            For Each wRow In wDs.Tables(TBL_NAME).Rows
+                wRow.BeginEdit()
                 wRow.Item("PatientID") = tData.PatientID
                 wRow.Item("MeasDateTime") = tData.MeasDateTime
                 wRow.Item("MeasMach") = tData.MeasMach
@@ -605,22 +535,22 @@ Public Class clsMeasMain
                 wRow.Item("UpdateUserName") = tData.UpdateUserName
                 wRow.Item("UpdateDateTime") = Now
                 wRow.Item("Comment") = tData.Comment
-                wRow.EndEdit()                                      '   ç¿ïWÇÉçÅ[Éhñº@ç≈èIçXêVÇåãíË
+                wRow.EndEdit()
             Next wRow
-            da.Update(wDs, TBL_NAME)                                ' MeasMainìêèdÅ¶
+            da.Update(wDs, TBL_NAME)
         Catch ex As Exception
             sErr = ex.Message
             WriteLogFile("Err:MeasMain:UpdateRecord2:" & ex.Message)
             Return False
         Finally
-            wDs.Dispose()                                           ' wDs âï˙
+            wDs.Dispose()
         End Try
         Return True
     End Function
     Public Function GetData(ByVal sCondition As String, _
                             ByRef tData() As tMeasMain, _
                             ByRef lnCnt As Long, _
-                            Optional ByRef sErr As String = "") As Boolean                                         ' ÉfÅ[É^ÇéÊìæ(DataSetåì)
+                            Optional ByRef sErr As String = "") As Boolean
         Dim wRow As DataRow
         Dim da As OleDbDataAdapter
         Dim cb As OleDbCommandBuilder
@@ -684,7 +614,7 @@ Public Class clsMeasMain
         Return True
     End Function
     Public Function PutData(ByRef tData() As tMeasMain, _
-                            Optional ByRef sErr As String = "") As Boolean                                         ' ÉfÅ[É^Çí«â¡ÇÃÇ›(DataTableåì)
+                            Optional ByRef sErr As String = "") As Boolean
         Dim wRow As DataRow
         Dim da As OleDbDataAdapter
         Dim cb As OleDbCommandBuilder
@@ -693,8 +623,8 @@ Public Class clsMeasMain
         Dim ii As Long
         Dim tim As Date = Now
         Try
-            da = New OleDbDataAdapter(SelectSQL, sqlConn)          ' DataAdapter ÇçÏê¨
-            da.Fill(wDs, TBL_NAME)                                  ' DataAdapterÇ÷MeasMainÇÉçÅ[Éh
+            da = New OleDbDataAdapter(SelectSQL, sqlConn)
+            da.Fill(wDs, TBL_NAME)
             dt = wDs.Tables(TBL_NAME)
             For ii = LBound(tData) To UBound(tData)
                 With tData(ii)
@@ -738,7 +668,7 @@ Public Class clsMeasMain
                     dt.Rows.Add(wRow)
                 End With
             Next ii
-            cb = New OleDbCommandBuilder(da)                        ' OleDBDataAdapterÇóòópÇµÇƒOleDBCommandBuilder(ADO .NET)ÇçÏê¨ÅiNEEDEDÅj
+            cb = New OleDbCommandBuilder(da)
             da.Update(wDs, TBL_NAME)
         Catch ex As Exception
             sErr = ex.Message
