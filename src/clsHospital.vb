@@ -290,14 +290,14 @@ Public Class clsHospital
         Dim sqlDa As OleDbDataAdapter
         Dim dRow As DataRow
         Dim dtSet As New DataSet
-        Dim tabCal As New DataTable
+        Dim tabHospital As New DataTable
         Dim ctime As DateTime = Now
 
         Try
             sqlDa = New OleDbDataAdapter(SelectSQL, sqlConn)
             sqlDa.Fill(dtSet, TBL_NAME)
-            tabCal = dtSet.Tables(TBL_NAME)
-            dRow = tabCal.NewRow
+            tabHospital = dtSet.Tables(TBL_NAME)
+            dRow = tabHospital.NewRow
             dRow.Item("LastName") = tData.LastName
             dRow.Item("FirstName") = tData.FirstName
             dRow.Item("Address") = tData.Address
@@ -305,7 +305,7 @@ Public Class clsHospital
             dRow.Item("Email") = tData.Email
             dRow.Item("CompanyName") = tData.CompanyName
             dRow.Item("CreateDateTime") = ctime
-            tabCal.Rows.Add(dRow)
+            tabHospital.Rows.Add(dRow)
             cmdBld = New OleDbCommandBuilder(sqlDa)
             sqlDa.Update(dtSet, TBL_NAME)
         Catch ex As Exception

@@ -299,33 +299,33 @@ Public Class clsLoginUser
                             ByRef lnCnt As Long, _
                             Optional ByRef sErr As String = "") As Boolean
 
-        Dim sqlCm As OleDbDataAdapter
-        Dim rowSample As DataRow
+        Dim sqlDa As OleDbDataAdapter
+        Dim rowUser As DataRow
         Dim ds As New DataSet
         Dim intIdx As Integer
         Try
             '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
             ''' レコードの取り込み
             '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
-            sqlCm = New OleDbDataAdapter(SelectSQL & " " & sCondition, sqlConn)
-            sqlCm.Fill(ds, TBL_NAME)
-            Dim sqlCommb As New OleDbCommandBuilder(sqlCm)
-            For Each rowSample In ds.Tables(TBL_NAME).Rows
+            sqlDa = New OleDbDataAdapter(SelectSQL & " " & sCondition, sqlConn)
+            sqlDa.Fill(ds, TBL_NAME)
+            Dim sqlCb As New OleDbCommandBuilder(sqlDa)
+            For Each rowUser In ds.Tables(TBL_NAME).Rows
                 ReDim Preserve tData(intIdx)           ' 配列の再定義() 
                 With tData(intIdx)
-                    .ID = "" & rowSample.Item("ID")
-                    .UserName = "" & rowSample.Item("UserName")
-                    .UserPassword = "" & rowSample.Item("UserPassword")
-                    .Authority = "" & rowSample.Item("Authority")
-                    .Hide = "" & rowSample.Item("Hide")
-                    If Not IsDBNull(rowSample.Item("LastLoginDateTime")) Then
-                        .LastLoginDateTime = rowSample.Item("LastLoginDateTime")
+                    .ID = "" & rowUser.Item("ID")
+                    .UserName = "" & rowUser.Item("UserName")
+                    .UserPassword = "" & rowUser.Item("UserPassword")
+                    .Authority = "" & rowUser.Item("Authority")
+                    .Hide = "" & rowUser.Item("Hide")
+                    If Not IsDBNull(rowUser.Item("LastLoginDateTime")) Then
+                        .LastLoginDateTime = rowUser.Item("LastLoginDateTime")
                     End If
-                    If Not IsDBNull(rowSample.Item("LastLogoutDateTime")) Then
-                        .LastLogoutDateTime = rowSample.Item("LastLogoutDateTime")
+                    If Not IsDBNull(rowUser.Item("LastLogoutDateTime")) Then
+                        .LastLogoutDateTime = rowUser.Item("LastLogoutDateTime")
                     End If
-                    .Reserve = "" & rowSample.Item("Reserve")
-                    .CreateDateTime = "" & rowSample.Item("CreateDateTime")
+                    .Reserve = "" & rowUser.Item("Reserve")
+                    .CreateDateTime = "" & rowUser.Item("CreateDateTime")
 
                 End With
                 intIdx += 1

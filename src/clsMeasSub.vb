@@ -562,10 +562,10 @@ Public Class clsMeasSub
 
     Public Function UpdateRecord2(ByVal tData As tMeasSub, Optional ByVal sID As String = "", Optional ByVal sMeasureID As String = "", Optional ByRef sErr As String = "") As Boolean
         Dim sSql, strWhere As String
-        Dim dsCustomer As New DataSet()
-        Dim daCustomer As OleDbDataAdapter
-        Dim cvCustomer As OleDbCommandBuilder
-        Dim rowCustomer As DataRow
+        Dim dsMeasSub As New DataSet()
+        Dim daMeasSub As OleDbDataAdapter
+        Dim cbMeasSub As OleDbCommandBuilder
+        Dim rowMeasSub As DataRow
         Dim lstParam As New List(Of String)
 
         strWhere = ""
@@ -594,62 +594,62 @@ Public Class clsMeasSub
             sSql = sSql & IIf(strWhere = "", "", " WHERE " & strWhere)
 
             ' sSql already begins with " WHERE", so no separating space is added here.
-            daCustomer = New OleDbDataAdapter(SelectSQL & sSql, sqlConn)
+            daMeasSub = New OleDbDataAdapter(SelectSQL & sSql, sqlConn)
             For Each sParam As String In lstParam
-                daCustomer.SelectCommand.Parameters.AddWithValue("?", CLng(sParam))
+                daMeasSub.SelectCommand.Parameters.AddWithValue("?", CLng(sParam))
             Next
-            daCustomer.Fill(dsCustomer, TBL_NAME)
+            daMeasSub.Fill(dsMeasSub, TBL_NAME)
 
             ' The command builder derives the UPDATE from SELECT *, which needs the table's key
             ' column among the selected columns to locate each row.
-            cvCustomer = New OleDbCommandBuilder(daCustomer)
+            cbMeasSub = New OleDbCommandBuilder(daMeasSub)
 
 
             ' Every matching row receives the same values, MeasureID included.
-            For Each rowCustomer In dsCustomer.Tables(TBL_NAME).Rows
-                rowCustomer.BeginEdit()
-                rowCustomer("MeasureID") = tData.MeasureID
-                rowCustomer("MeasDateTime") = tData.MeasDateTime                '計測日時
-                rowCustomer("Exclude") = tData.Exclude                           '除外フラグ
-                rowCustomer("Sleep") = tData.Sleep                             '睡眠フラグ
-                rowCustomer("Manual") = tData.Manual                            '手動計測フラグ
-                rowCustomer("DataID") = tData.DataID  'データID
-                rowCustomer("Comment") = tData.Comment   'コメント
-                rowCustomer("KorO") = tData.KorO
-                rowCustomer("KPp") = tData.KPp
-                rowCustomer("KDia") = tData.KDia
-                rowCustomer("KPul") = tData.KPul
-                rowCustomer("KSys") = (tData.KPp + tData.KDia)
+            For Each rowMeasSub In dsMeasSub.Tables(TBL_NAME).Rows
+                rowMeasSub.BeginEdit()
+                rowMeasSub("MeasureID") = tData.MeasureID
+                rowMeasSub("MeasDateTime") = tData.MeasDateTime                '計測日時
+                rowMeasSub("Exclude") = tData.Exclude                           '除外フラグ
+                rowMeasSub("Sleep") = tData.Sleep                             '睡眠フラグ
+                rowMeasSub("Manual") = tData.Manual                            '手動計測フラグ
+                rowMeasSub("DataID") = tData.DataID  'データID
+                rowMeasSub("Comment") = tData.Comment   'コメント
+                rowMeasSub("KorO") = tData.KorO
+                rowMeasSub("KPp") = tData.KPp
+                rowMeasSub("KDia") = tData.KDia
+                rowMeasSub("KPul") = tData.KPul
+                rowMeasSub("KSys") = (tData.KPp + tData.KDia)
                 ' These are the same formulas as in InsertRecord, written to the row; tData itself
                 ' is not changed. 3.0# and 3 give the same result, because / always divides as
                 ' Double.
-                rowCustomer("KMap") = VB.Fix(tData.KDia + (tData.KPp / 3.0#))
-                rowCustomer("KDP") = VB.Fix((tData.KPp + tData.KDia) * tData.KPul / 100.0#) / 10
-                rowCustomer("KError") = tData.KError
-                rowCustomer("KEcode") = tData.KEcode
-                rowCustomer("OPp") = tData.OPp
-                rowCustomer("ODia") = tData.ODia
-                rowCustomer("OPul") = tData.OPul
-                rowCustomer("OSys") = (tData.OPp + tData.ODia)
-                rowCustomer("OMap") = VB.Fix(tData.ODia + (tData.OPp / 3.0#))
-                rowCustomer("ODP") = VB.Fix((tData.OPp + tData.ODia) * tData.OPul / 100.0#) / 10
-                rowCustomer("OError") = tData.OError
-                rowCustomer("OEcode") = tData.OEcode
-                rowCustomer("KODataID") = tData.KODataID
+                rowMeasSub("KMap") = VB.Fix(tData.KDia + (tData.KPp / 3.0#))
+                rowMeasSub("KDP") = VB.Fix((tData.KPp + tData.KDia) * tData.KPul / 100.0#) / 10
+                rowMeasSub("KError") = tData.KError
+                rowMeasSub("KEcode") = tData.KEcode
+                rowMeasSub("OPp") = tData.OPp
+                rowMeasSub("ODia") = tData.ODia
+                rowMeasSub("OPul") = tData.OPul
+                rowMeasSub("OSys") = (tData.OPp + tData.ODia)
+                rowMeasSub("OMap") = VB.Fix(tData.ODia + (tData.OPp / 3.0#))
+                rowMeasSub("ODP") = VB.Fix((tData.OPp + tData.ODia) * tData.OPul / 100.0#) / 10
+                rowMeasSub("OError") = tData.OError
+                rowMeasSub("OEcode") = tData.OEcode
+                rowMeasSub("KODataID") = tData.KODataID
                 ' CreateDateTime is not touched, so an update keeps the original creation time.
-                rowCustomer("UpdateDateTime") = Now()
+                rowMeasSub("UpdateDateTime") = Now()
 
-                rowCustomer.EndEdit()
-            Next rowCustomer
+                rowMeasSub.EndEdit()
+            Next rowMeasSub
 
-            daCustomer.Update(dsCustomer, TBL_NAME)
+            daMeasSub.Update(dsMeasSub, TBL_NAME)
 
         Catch ex As Exception
             sErr = ex.Message
             WriteLogFile("Err:" & TBL_NAME & ":" & "UpdateRecord2:" & ex.Message)
             Return False
         Finally
-            dsCustomer.Dispose()
+            dsMeasSub.Dispose()
         End Try
         Return True
     End Function
@@ -658,19 +658,19 @@ Public Class clsMeasSub
     ''' sCondition is appended after SELECT * FROM MeasSub, the same way as in CreateRecordSet.
     ''' </summary>
     Public Function GetData(ByVal sCondition As String, ByRef tData() As tMeasSub, ByRef lnCnt As Long, Optional ByRef sErr As String = "") As Boolean
-        Dim dsCustomer As New DataSet()
-        Dim daCustomer As OleDbDataAdapter
-        Dim cvCustomer As OleDbCommandBuilder
-        Dim rowCustomer As DataRow
+        Dim dsMeasSub As New DataSet()
+        Dim daMeasSub As OleDbDataAdapter
+        Dim cbMeasSub As OleDbCommandBuilder
+        Dim rowMeasSub As DataRow
         Dim nCnt As Integer
 
         Try
-            daCustomer = New OleDbDataAdapter(SelectSQL & " " & sCondition, sqlConn)
-            daCustomer.Fill(dsCustomer, TBL_NAME)
+            daMeasSub = New OleDbDataAdapter(SelectSQL & " " & sCondition, sqlConn)
+            daMeasSub.Fill(dsMeasSub, TBL_NAME)
 
-            cvCustomer = New OleDbCommandBuilder(daCustomer)
+            cbMeasSub = New OleDbCommandBuilder(daMeasSub)
 
-            For Each rowCustomer In dsCustomer.Tables(TBL_NAME).Rows
+            For Each rowMeasSub In dsMeasSub.Tables(TBL_NAME).Rows
 
                 ' The array grows by one element per row, keeping the entries already filled.
                 ReDim Preserve tData(nCnt)
@@ -678,37 +678,37 @@ Public Class clsMeasSub
 
                 ' Concatenating with "" turns DBNull into an empty string before the implicit
                 ' conversion to the field type.
-                tData(nCnt).ID = "" & rowCustomer("ID")
-                tData(nCnt).MeasureID = "" & rowCustomer("MeasureID")
-                tData(nCnt).MeasDateTime = "" & rowCustomer("MeasDateTime")
-                tData(nCnt).Exclude = "" & rowCustomer("Exclude")
-                tData(nCnt).Sleep = "" & rowCustomer("Sleep")
-                tData(nCnt).Manual = "" & rowCustomer("Manual")
-                tData(nCnt).DataID = "" & rowCustomer("DataID")
-                tData(nCnt).Comment = "" & rowCustomer("Comment")
-                tData(nCnt).KorO = "" & rowCustomer("KorO")
-                tData(nCnt).KPp = "" & rowCustomer("KPp")
-                tData(nCnt).KDia = "" & rowCustomer("KDia")
-                tData(nCnt).KPul = "" & rowCustomer("KPul")
-                tData(nCnt).KSys = "" & rowCustomer("KSys")
-                tData(nCnt).KMap = "" & rowCustomer("KMap")
-                tData(nCnt).KDP = "" & rowCustomer("KDP")
-                tData(nCnt).KError = "" & rowCustomer("KError")
-                tData(nCnt).KEcode = "" & rowCustomer("KEcode")
-                tData(nCnt).OPp = "" & rowCustomer("OPp")
-                tData(nCnt).ODia = "" & rowCustomer("ODia")
-                tData(nCnt).OPul = "" & rowCustomer("OPul")
-                tData(nCnt).OSys = "" & rowCustomer("OSys")
-                tData(nCnt).OMap = "" & rowCustomer("OMap")
-                tData(nCnt).ODP = "" & rowCustomer("ODP")
-                tData(nCnt).OError = "" & rowCustomer("OError")
-                tData(nCnt).OEcode = "" & rowCustomer("OEcode")
-                tData(nCnt).KODataID = "" & rowCustomer("KODataID")
-                tData(nCnt).CreateDateTime = "" & rowCustomer("CreateDateTime")
-                tData(nCnt).UpdateDateTime = "" & rowCustomer("UpdateDateTime")
+                tData(nCnt).ID = "" & rowMeasSub("ID")
+                tData(nCnt).MeasureID = "" & rowMeasSub("MeasureID")
+                tData(nCnt).MeasDateTime = "" & rowMeasSub("MeasDateTime")
+                tData(nCnt).Exclude = "" & rowMeasSub("Exclude")
+                tData(nCnt).Sleep = "" & rowMeasSub("Sleep")
+                tData(nCnt).Manual = "" & rowMeasSub("Manual")
+                tData(nCnt).DataID = "" & rowMeasSub("DataID")
+                tData(nCnt).Comment = "" & rowMeasSub("Comment")
+                tData(nCnt).KorO = "" & rowMeasSub("KorO")
+                tData(nCnt).KPp = "" & rowMeasSub("KPp")
+                tData(nCnt).KDia = "" & rowMeasSub("KDia")
+                tData(nCnt).KPul = "" & rowMeasSub("KPul")
+                tData(nCnt).KSys = "" & rowMeasSub("KSys")
+                tData(nCnt).KMap = "" & rowMeasSub("KMap")
+                tData(nCnt).KDP = "" & rowMeasSub("KDP")
+                tData(nCnt).KError = "" & rowMeasSub("KError")
+                tData(nCnt).KEcode = "" & rowMeasSub("KEcode")
+                tData(nCnt).OPp = "" & rowMeasSub("OPp")
+                tData(nCnt).ODia = "" & rowMeasSub("ODia")
+                tData(nCnt).OPul = "" & rowMeasSub("OPul")
+                tData(nCnt).OSys = "" & rowMeasSub("OSys")
+                tData(nCnt).OMap = "" & rowMeasSub("OMap")
+                tData(nCnt).ODP = "" & rowMeasSub("ODP")
+                tData(nCnt).OError = "" & rowMeasSub("OError")
+                tData(nCnt).OEcode = "" & rowMeasSub("OEcode")
+                tData(nCnt).KODataID = "" & rowMeasSub("KODataID")
+                tData(nCnt).CreateDateTime = "" & rowMeasSub("CreateDateTime")
+                tData(nCnt).UpdateDateTime = "" & rowMeasSub("UpdateDateTime")
                 nCnt = nCnt + 1
 
-            Next rowCustomer
+            Next rowMeasSub
 
 
         Catch ex As Exception
@@ -716,7 +716,7 @@ Public Class clsMeasSub
             WriteLogFile("Err:" & TBL_NAME & ":" & "GetData:" & ex.Message)
             Return False
         Finally
-            dsCustomer.Dispose()
+            dsMeasSub.Dispose()
             ' This is set in Finally, so lnCnt reports the rows copied even when an exception
             ' stops the loop. Callers should use lnCnt rather than UBound, because with zero rows
             ' tData is left as it was passed in.
@@ -726,74 +726,74 @@ Public Class clsMeasSub
     End Function
 
     Public Function PutData(ByRef tData() As tMeasSub, Optional ByRef sErr As String = "") As Boolean
-        Dim dsCustomer As New DataSet()
-        Dim daCustomer As OleDbDataAdapter
-        Dim cvCustomer As OleDbCommandBuilder
-        Dim tbCustomer As New DataTable
-        Dim rowCustomer As DataRow
+        Dim dsMeasSub As New DataSet()
+        Dim daMeasSub As OleDbDataAdapter
+        Dim cbMeasSub As OleDbCommandBuilder
+        Dim tbMeasSub As New DataTable
+        Dim rowMeasSub As DataRow
         Dim nRow As Long
         Dim ldDateTime As DateTime
 
         ldDateTime = Now()
 
         Try
-            daCustomer = New OleDbDataAdapter(SelectSQL, sqlConn)
+            daMeasSub = New OleDbDataAdapter(SelectSQL, sqlConn)
             ' Fill loads every existing row to get the table schema. Those rows stay Unchanged, so
             ' Update only inserts the rows added below.
-            daCustomer.Fill(dsCustomer, TBL_NAME)
+            daMeasSub.Fill(dsMeasSub, TBL_NAME)
 
-            tbCustomer = dsCustomer.Tables(TBL_NAME)
+            tbMeasSub = dsMeasSub.Tables(TBL_NAME)
 
             ' If tData is Nothing, UBound throws; this is caught and the method returns False.
             For nRow = LBound(tData) To UBound(tData)
-                rowCustomer = tbCustomer.NewRow()
+                rowMeasSub = tbMeasSub.NewRow()
 
-                rowCustomer("MeasureID") = tData(nRow).MeasureID
-                rowCustomer("MeasDateTime") = tData(nRow).MeasDateTime
-                rowCustomer("Exclude") = tData(nRow).Exclude
-                rowCustomer("Sleep") = tData(nRow).Sleep
-                rowCustomer("Manual") = tData(nRow).Manual
-                rowCustomer("DataID") = tData(nRow).DataID
-                rowCustomer("Comment") = tData(nRow).Comment
-                rowCustomer("KorO") = tData(nRow).KorO
-                rowCustomer("KPp") = tData(nRow).KPp
-                rowCustomer("KDia") = tData(nRow).KDia
-                rowCustomer("KPul") = tData(nRow).KPul
-                rowCustomer("KSys") = (tData(nRow).KPp + tData(nRow).KDia)
-                rowCustomer("KMap") = VB.Fix(tData(nRow).KDia + (tData(nRow).KPp / 3.0#))
-                rowCustomer("KDP") = VB.Fix((tData(nRow).KPp + tData(nRow).KDia) * tData(nRow).KPul / 100.0#) / 10
-                rowCustomer("KError") = tData(nRow).KError
-                rowCustomer("KEcode") = tData(nRow).KEcode
-                rowCustomer("OPp") = tData(nRow).OPp
-                rowCustomer("ODia") = tData(nRow).ODia
-                rowCustomer("OPul") = tData(nRow).OPul
-                rowCustomer("OSys") = (tData(nRow).OPp + tData(nRow).ODia)
-                rowCustomer("OMap") = VB.Fix(tData(nRow).ODia + (tData(nRow).OPp / 3.0#))
-                rowCustomer("ODP") = VB.Fix((tData(nRow).OPp + tData(nRow).ODia) * tData(nRow).OPul / 100.0#) / 10
-                rowCustomer("OError") = tData(nRow).OError
-                rowCustomer("OEcode") = tData(nRow).OEcode
-                rowCustomer("KODataID") = tData(nRow).KODataID
+                rowMeasSub("MeasureID") = tData(nRow).MeasureID
+                rowMeasSub("MeasDateTime") = tData(nRow).MeasDateTime
+                rowMeasSub("Exclude") = tData(nRow).Exclude
+                rowMeasSub("Sleep") = tData(nRow).Sleep
+                rowMeasSub("Manual") = tData(nRow).Manual
+                rowMeasSub("DataID") = tData(nRow).DataID
+                rowMeasSub("Comment") = tData(nRow).Comment
+                rowMeasSub("KorO") = tData(nRow).KorO
+                rowMeasSub("KPp") = tData(nRow).KPp
+                rowMeasSub("KDia") = tData(nRow).KDia
+                rowMeasSub("KPul") = tData(nRow).KPul
+                rowMeasSub("KSys") = (tData(nRow).KPp + tData(nRow).KDia)
+                rowMeasSub("KMap") = VB.Fix(tData(nRow).KDia + (tData(nRow).KPp / 3.0#))
+                rowMeasSub("KDP") = VB.Fix((tData(nRow).KPp + tData(nRow).KDia) * tData(nRow).KPul / 100.0#) / 10
+                rowMeasSub("KError") = tData(nRow).KError
+                rowMeasSub("KEcode") = tData(nRow).KEcode
+                rowMeasSub("OPp") = tData(nRow).OPp
+                rowMeasSub("ODia") = tData(nRow).ODia
+                rowMeasSub("OPul") = tData(nRow).OPul
+                rowMeasSub("OSys") = (tData(nRow).OPp + tData(nRow).ODia)
+                rowMeasSub("OMap") = VB.Fix(tData(nRow).ODia + (tData(nRow).OPp / 3.0#))
+                rowMeasSub("ODP") = VB.Fix((tData(nRow).OPp + tData(nRow).ODia) * tData(nRow).OPul / 100.0#) / 10
+                rowMeasSub("OError") = tData(nRow).OError
+                rowMeasSub("OEcode") = tData(nRow).OEcode
+                rowMeasSub("KODataID") = tData(nRow).KODataID
                 ' Both timestamps come from one Now() taken before the loop, so every row in the
                 ' batch shares the same creation and update time.
-                rowCustomer("CreateDateTime") = ldDateTime
-                rowCustomer("UpdateDateTime") = ldDateTime
+                rowMeasSub("CreateDateTime") = ldDateTime
+                rowMeasSub("UpdateDateTime") = ldDateTime
 
-                tbCustomer.Rows.Add(rowCustomer)
+                tbMeasSub.Rows.Add(rowMeasSub)
             Next
 
             ' The builder derives the INSERT from the SELECT; it only has to exist before Update
             ' is called.
-            cvCustomer = New OleDbCommandBuilder(daCustomer)
+            cbMeasSub = New OleDbCommandBuilder(daMeasSub)
 
 
-            daCustomer.Update(dsCustomer, TBL_NAME)
+            daMeasSub.Update(dsMeasSub, TBL_NAME)
 
         Catch ex As Exception
             sErr = ex.Message
             WriteLogFile("Err:" & TBL_NAME & ":" & "PutData:" & ex.Message)
             Return False
         Finally
-            dsCustomer.Dispose()
+            dsMeasSub.Dispose()
         End Try
         Return True
     End Function
