@@ -21,7 +21,7 @@ Public Class clsFolder
 	Public ReadOnly Property Name() As String
 		Get
 			' A null Name comes back as an empty string.
-			Name = CStr(vbNullString & sqlDr.Item("Name"))
+			Name = vbNullString & sqlDr.Item("Name")
 		End Get
 	End Property
 
@@ -192,7 +192,7 @@ Public Class clsFolder
             sUpdateSQL = sUpdateSQL & "Name = ?,"
         End If
         If sMeasMode <> vbNullString Then
-            sUpdateSQL = sUpdateSQL & "MeasMode = " & sMeasMode.ToString & ","
+            sUpdateSQL = sUpdateSQL & "MeasMode = " & sMeasMode & ","
         End If
 
         ' Every branch above leaves a trailing comma, so this always swaps the last one for a
@@ -277,7 +277,7 @@ Public Class clsFolder
                 With tData(I)
                     .ID = CLng(vbNullString & drFolder("ID"))
                     .ParentID = CLng(vbNullString & drFolder("ParentID"))
-                    .Name = CStr(vbNullString & drFolder("Name"))
+                    .Name = vbNullString & drFolder("Name")
                     .MeasMode = CLng(vbNullString & drFolder("MeasMode"))
                     .Exempt = CBool(vbNullString & drFolder("Exempt"))
                     .CreateDateTime = CDate(vbNullString & drFolder("CreateDateTime"))
@@ -320,7 +320,7 @@ Public Class clsFolder
 	Private sqlDr As OleDbDataReader
 #End Region
 
-#Region "Contructor/Destructor"
+#Region "Constructor/Destructor"
 	Sub New()
 		Me.sqlConn = New OleDbConnection()
 	End Sub

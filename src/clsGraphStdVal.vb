@@ -1,6 +1,6 @@
 Option Explicit On 
 Imports System.Data
-Imports System.Data.Oledb
+Imports System.Data.OleDb
 
 
 Public Class clsGraphStdVal

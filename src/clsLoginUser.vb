@@ -170,12 +170,10 @@ Public Class clsLoginUser
         Dim sqlCm As OleDbCommand = Nothing                        ' 更新用SQL実行コマンド
         Dim sSQL As String = ""                                    ' 更新用SQL文
         Try
-            Dim sParamUserName As String = sUserName.Trim.ToString
-            Dim sParamUserPassword As String = sUserPassword.Trim.ToString
             sSQL = InsertSQL & "?,?,?);"
             sqlCm = New OleDbCommand(sSQL, sqlConn)
-            sqlCm.Parameters.AddWithValue("?", sParamUserName)
-            sqlCm.Parameters.AddWithValue("?", sParamUserPassword)
+            sqlCm.Parameters.AddWithValue("?", sUserName.Trim)
+            sqlCm.Parameters.AddWithValue("?", sUserPassword.Trim)
             sqlCm.Parameters.AddWithValue("?", nAuthority)
             sqlCm.ExecuteNonQuery()
 

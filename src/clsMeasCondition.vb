@@ -4,7 +4,7 @@ Option Explicit On
 Imports System.Data.OleDb
 Public Class clsMeasCondition
 
-	Public structure tMeasCondition
+	Public Structure tMeasCondition
 		Dim ID As Long
 		Dim PatientID As Long
 		Dim RecorderType As String
@@ -32,7 +32,7 @@ Public Class clsMeasCondition
         Dim MaxRate As String
         Dim CreateDateTime As Date
         Dim UpdateDateTime As Date
-	End structure
+	End Structure
 
 	Private Const SelectSQL As String = "SELECT * FROM MeasCondition"
 	Private Const DeleteSQL As String = "DELETE FROM MeasCondition"
@@ -384,28 +384,28 @@ Public Class clsMeasCondition
 
             For Each drUpd In dsUpdSet.Tables(TBL_NAME).Rows
                 drUpd.BeginEdit()
-                drUpd("PatientID") = CLng(tData.PatientID)
+                drUpd("PatientID") = tData.PatientID
                 drUpd("RecorderType") = tData.RecorderType
-                drUpd("LendDateTime") = CDate(tData.LendDateTime)
+                drUpd("LendDateTime") = tData.LendDateTime
                 drUpd("RecorderSN") = tData.RecorderSN
-                drUpd("Display") = CBool(tData.Display)
+                drUpd("Display") = tData.Display
                 drUpd("DataID") = tData.DataID
-                drUpd("IntervalMode") = CInt(tData.IntervalMode)
-                drUpd("Sleep") = CInt(tData.Sleep)
-                drUpd("Start1") = CDate(tData.Start1)
-                drUpd("Interval1") = CInt(tData.Interval1)
-                drUpd("Start2") = CDate(tData.Start2)
-                drUpd("Interval2") = CInt(tData.Interval2)
-                drUpd("Start3") = CDate(tData.Start3)
-                drUpd("Interval3") = CInt(tData.Interval3)
-                drUpd("Start4") = CDate(tData.Start4)
-                drUpd("Interval4") = CInt(tData.Interval4)
-                drUpd("Start5") = CDate(tData.Start5)
-                drUpd("Interval5") = CInt(tData.Interval5)
-                drUpd("Start6") = CDate(tData.Start6)
-                drUpd("Interval6") = CInt(tData.Interval6)
-                drUpd("EndTime") = CDate(tData.EndTime)
-                drUpd("Buzzer") = CBool(tData.Buzzer)
+                drUpd("IntervalMode") = tData.IntervalMode
+                drUpd("Sleep") = tData.Sleep
+                drUpd("Start1") = tData.Start1
+                drUpd("Interval1") = tData.Interval1
+                drUpd("Start2") = tData.Start2
+                drUpd("Interval2") = tData.Interval2
+                drUpd("Start3") = tData.Start3
+                drUpd("Interval3") = tData.Interval3
+                drUpd("Start4") = tData.Start4
+                drUpd("Interval4") = tData.Interval4
+                drUpd("Start5") = tData.Start5
+                drUpd("Interval5") = tData.Interval5
+                drUpd("Start6") = tData.Start6
+                drUpd("Interval6") = tData.Interval6
+                drUpd("EndTime") = tData.EndTime
+                drUpd("Buzzer") = tData.Buzzer
                 drUpd("FirstRate") = tData.FirstRate
                 drUpd("MAXRate") = tData.MaxRate
                 drUpd("UpdateDateTime") = Now

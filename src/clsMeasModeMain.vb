@@ -113,7 +113,7 @@ Public Class clsMeasModeMain
     '***********************************************************
     ReadOnly Property HasRows() As Boolean
         Get
-            If sqldr.IsClosed Then
+            If sqlDr.IsClosed Then
                 HasRows = False
             Else
                 HasRows = sqlDr.HasRows()
@@ -333,7 +333,7 @@ Public Class clsMeasModeMain
             Dim sqlDa As New OleDbDataAdapter(SelectSQL & " " & sCondition, sqlConn)
 
             ' データセットに読み込む
-            sqldA.Fill(myDS, TBL_NAME)
+            sqlDa.Fill(myDs, TBL_NAME)
             ' コマンドビルダーを作成する
             Dim sqlCb As New OleDbCommandBuilder(sqlDa)
 

@@ -137,7 +137,7 @@ Public Class clsMeasModeSub
     '***********************************************************
     ReadOnly Property HasRows() As Boolean
         Get
-            If sqldr.IsClosed Then
+            If sqlDr.IsClosed Then
                 HasRows = False
             Else
                 HasRows = sqlDr.HasRows()
@@ -366,7 +366,7 @@ Public Class clsMeasModeSub
             Dim sqlDa As New OleDbDataAdapter(SelectSQL & " " & sCondition, sqlConn)
 
             ' データセットに読み込む
-            sqldA.Fill(myDS, TBL_NAME)
+            sqlDa.Fill(myDs, TBL_NAME)
             ' コマンドビルダーを作成する
             Dim sqlCb As New OleDbCommandBuilder(sqlDa)
 

@@ -517,11 +517,11 @@ Public Class clsPatient
 
         Try
             If sID.Trim <> "" And sKarteNo.Trim = "" Then
-                strWhere = " WHERE ID = " & sID.ToString
+                strWhere = " WHERE ID = " & sID
             ElseIf sID.Trim = "" And sKarteNo.Trim <> "" Then
-                strWhere = " WHERE KarteNo = '" & ChgQuotaChar(sKarteNo.ToString) & "'"
+                strWhere = " WHERE KarteNo = '" & ChgQuotaChar(sKarteNo) & "'"
             Else
-                strWhere = " WHERE ID = " & sID.ToString & " AND KarteNo = '" & ChgQuotaChar(sKarteNo.ToString) & "'"
+                strWhere = " WHERE ID = " & sID & " AND KarteNo = '" & ChgQuotaChar(sKarteNo) & "'"
             End If
             Dim daIn As New System.Data.OleDb.OleDbDataAdapter(SelectSQL & strWhere, sqlConn)
             daIn.Fill(dsSet, TBL_NAME)
